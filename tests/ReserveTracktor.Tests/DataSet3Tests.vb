@@ -103,12 +103,19 @@ Public Class DataSet3Tests
         AssertBookings(CType(ds.Copy(), DataSet3))
     End Sub
 
-    <Fact>
-    Public Sub RoundTripsThroughXml()
+    Private Shared Function Serialized(ds As DataSet3) As DataSet3
         Dim serializer As New XmlSerializer(GetType(DataSet3))
         Dim text As New StringWriter()
-        serializer.Serialize(text, Booked())
-        AssertBookings(CType(serializer.Deserialize(New StringReader(text.ToString())), DataSet3))
+        serializer.Serialize(text, ds)
+        Return CType(serializer.Deserialize(New StringReader(text.ToString())), DataSet3)
+    End Function
+
+    <Fact>
+    Public Sub RoundTripsThroughXml()
+        AssertBookings(Serialized(Booked()))
+        Dim exclude = Booked()
+        exclude.SchemaSerializationMode = SchemaSerializationMode.ExcludeSchema
+        AssertBookings(Serialized(exclude))
 
         Dim file As New StringWriter()
         Booked().WriteXml(file, XmlWriteMode.WriteSchema)
@@ -148,16 +155,6 @@ Public Class DataSet3Tests
         Dim ds = Booked()
         ds.Tables.Remove("DataTable1")
         Assert.Null(ds.DataTable1)
-    End Sub
-
-    <Fact>
-    Public Sub XmlSerializerExcludingSchemaKeepsRows()
-        Dim ds = Booked()
-        ds.SchemaSerializationMode = SchemaSerializationMode.ExcludeSchema
-        Dim serializer As New XmlSerializer(GetType(DataSet3))
-        Dim text As New StringWriter()
-        serializer.Serialize(text, ds)
-        AssertBookings(CType(serializer.Deserialize(New StringReader(text.ToString())), DataSet3))
     End Sub
 
 End Class
