@@ -103,6 +103,13 @@ Public Class DataSet3Tests
         AssertBookings(CType(ds.Copy(), DataSet3))
     End Sub
 
+    Private Shared Sub AssertRoundTripsInBothSchemaModes(roundTrip As Func(Of DataSet3, DataSet3))
+        AssertBookings(roundTrip(Booked()))
+        Dim exclude = Booked()
+        exclude.SchemaSerializationMode = SchemaSerializationMode.ExcludeSchema
+        AssertBookings(roundTrip(exclude))
+    End Sub
+
     Private Shared Function Serialized(ds As DataSet3) As DataSet3
         Dim serializer As New XmlSerializer(GetType(DataSet3))
         Dim text As New StringWriter()
@@ -112,10 +119,7 @@ Public Class DataSet3Tests
 
     <Fact>
     Public Sub RoundTripsThroughXml()
-        AssertBookings(Serialized(Booked()))
-        Dim exclude = Booked()
-        exclude.SchemaSerializationMode = SchemaSerializationMode.ExcludeSchema
-        AssertBookings(Serialized(exclude))
+        AssertRoundTripsInBothSchemaModes(AddressOf Serialized)
 
         Dim file As New StringWriter()
         Booked().WriteXml(file, XmlWriteMode.WriteSchema)
@@ -140,10 +144,7 @@ Public Class DataSet3Tests
 
     <Fact>
     Public Sub RoundTripsThroughBinaryFormatter()
-        AssertBookings(Formatted(Booked()))
-        Dim exclude = Booked()
-        exclude.SchemaSerializationMode = SchemaSerializationMode.ExcludeSchema
-        AssertBookings(Formatted(exclude))
+        AssertRoundTripsInBothSchemaModes(AddressOf Formatted(Of DataSet3))
 
         Dim table = Formatted(Booked().DataTable1)
         Assert.Equal(2, table.Count)
